@@ -71,6 +71,14 @@ namespace EcoCalc
 			_exitNow=true;
 		}
 
+		[STAThread]
+		static void Main()
+		{
+			EcoCalc form = new EcoCalc();
+			if (!form._exitNow)
+				Application.Run(form);
+		}
+
 		protected override void Dispose( bool disposing )
 		{
 			if( disposing )

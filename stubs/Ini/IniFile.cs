@@ -22,15 +22,20 @@ namespace Ini
         List<string> Load(out Encoding encoding)
         {
             var lines = new List<string>();
-            encoding = Encoding.UTF8;
+            encoding = new UTF8Encoding(false);
             if (!File.Exists(path))
                 return lines;
-            using (var reader = new StreamReader(path, Encoding.UTF8, true))
+            // The file keeps its encoding: UTF-16 or UTF-8 with a byte order mark, else UTF-8.
+            byte[] data = File.ReadAllBytes(path);
+            if (data.Length >= 2 && data[0] == 0xFF && data[1] == 0xFE)
+                encoding = Encoding.Unicode;
+            else if (data.Length >= 3 && data[0] == 0xEF && data[1] == 0xBB && data[2] == 0xBF)
+                encoding = Encoding.UTF8;
+            using (var reader = new StreamReader(new MemoryStream(data), encoding, true))
             {
                 string line;
                 while ((line = reader.ReadLine()) != null)
                     lines.Add(line);
-                encoding = reader.CurrentEncoding;
             }
             return lines;
         }

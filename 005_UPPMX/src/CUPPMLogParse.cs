@@ -119,6 +119,8 @@ namespace UPPMX
                     {
                         // compute yearly from average rate
                         summaryStats.yearlyWH = summaryStats.Ytd_WH * 365 / dateRange.TotalDays;
+                        summaryStats.yearly_ScreenOff = summaryStats.Ytd_ScreenOff * 365 / dateRange.TotalDays;
+                        summaryStats.yearly_Sleep = summaryStats.Ytd_Sleep * 365 / dateRange.TotalDays;
                     }
                 }
                 else

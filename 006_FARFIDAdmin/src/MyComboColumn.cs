@@ -73,6 +73,8 @@ namespace FARFIDAdmin
 			{
 				_bIsComboBound = true;
 				DataGridTableStyle.DataGrid.Controls.Add(_cboColumn);
+				// Mono fills a hidden combo box's list only when it is handed the BindingContext.
+				_cboColumn.BindingContext = DataGridTableStyle.DataGrid.BindingContext;
 			}
 			_iRowNum 	= rowNum;		
 			_cmSource 	= source;				
@@ -96,11 +98,11 @@ namespace FARFIDAdmin
 				if (objSelValue.ToString()=="")
 				{
 					// Yeah, we want a cbo selected item that's a #
-					_cboColumn.SelectedValue = _defaultValue;
+					_cboColumn.SelectedValue = AsLookupValue(_defaultValue);
 				}
 				else
 				{
-					_cboColumn.SelectedValue = objSelValue;
+					_cboColumn.SelectedValue = AsLookupValue(objSelValue);
 				}
 			}
 			else
@@ -121,6 +123,13 @@ namespace FARFIDAdmin
 			// Focus is what later lets Leave fire, and Leave is the only place the chosen value is
 			// written back.
 			_cboColumn.Focus( );
+		}
+		//----------------------------------------------------------------------
+		// Mono's combo box matches SelectedValue by Equals, so the cell's value takes the type of
+		// the lookup's value column ("2" finds the row whose Id is 2).
+		private object AsLookupValue( object objValue )
+		{
+			return Convert.ChangeType( objValue, ((DataTable)_objSource).Columns[_strValue].DataType );
 		}
 		//----------------------------------------------------------------------
 		public void cboColumn_Leave( object sender, System.EventArgs e )

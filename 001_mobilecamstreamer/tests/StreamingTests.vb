@@ -1,0 +1,100 @@
+Imports System.Net
+
+' Registers and streams through the real form against the webcamview stand-in on a loopback port
+' (the port that the tests' App.config names).
+Public Class StreamingTests
+    Implements IDisposable
+
+    Private ReadOnly frames As String = Path.Combine(Path.GetTempPath(), "mcs-frames-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly server As New WebCamView.Server(18089, frames, 100, 30)
+
+    Public Sub New()
+        server.Start()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        server.Stop()
+        Directory.Delete(frames, True)
+    End Sub
+
+    Private Shared Function Request(ByVal address As String) As String
+        Using client As New WebClient()
+            client.DownloadString("http://localhost:18089/webcamview/" & address)
+            Return client.ResponseHeaders("Elneto-webcam-response")
+        End Using
+    End Function
+
+    Private Shared Sub Register(ByVal h As FormHarness, ByVal id As String, ByVal password As String)
+        Assert.True(h.WaitFor(Function() h.Find(Of ComboBox)("cmbCams").Items.Count > 0))
+        h.Find(Of Button)("btnAccountSetup").PerformClick()
+        h.Find(Of TextBox)("txtCameraID").Text = id
+        h.Find(Of TextBox)("txtPassword").Text = password
+        h.Find(Of TextBox)("txtConfirmPassword").Text = password
+        h.Find(Of Button)("btnSubmit").PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub RegisteringStoresTheCameraOnTheServerAndInDataXmlAndATakenIdIsRefused()
+        Assert.Equal("Ok", Request("register.do?app_id=&web_cam_id=taken1&pwd=eA==&version=1.0"))
+        Using h As New FormHarness()
+            Register(h, "taken1", "secret1")
+            Assert.Equal({"The camera ID taken1 is already registered."}, h.Messages.ToArray())
+            Assert.Null(h.DataValue("CameraName1"))
+
+            h.Messages.Clear()
+            Register(h, "camera1", "secret1")
+            Assert.Equal({h.Message("MSGRegistered")}, h.Messages.ToArray())
+            Assert.Equal("Ok", Request("ping.do?app_id=&web_cam_id=camera1&version=1.0"))
+            Assert.Equal(EncryptString("Test Camera"), h.DataValue("CameraName1"))
+            Assert.Equal(EncryptString("camera1"), h.DataValue("WebCamID1"))
+            Assert.Equal(EncryptString("secret1"), h.DataValue("Password1"))
+            Assert.Equal(EncryptString(""), h.DataValue("AppID1"))
+            Assert.Equal("True", h.DataValue("StartPing"))
+            Assert.Equal("camera1", h.Find(Of Label)("lblWebCamIDVal").Text)
+            Assert.Equal("Test Camera", h.Find(Of TextBox)("lblWebCamNameVal").Text)
+            Assert.True(h.Find(Of GroupBox)("gboxHome").Visible)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StartedStreamingPushesFramesUntilStopped()
+        Using h As New FormHarness()
+            Register(h, "camera2", "secret2")
+            Dim status = h.Find(Of Label)("lblStatusVal")
+            Assert.True(h.WaitFor(Function() Directory.GetFiles(frames).Length >= 4, 20))
+            Assert.True(h.WaitFor(Function() status.Text = "Connected and Streaming"))
+            Dim first = Directory.GetFiles(frames).OrderBy(Function(f) f).First()
+            Using frame As New Drawing.Bitmap(first)
+                Assert.Equal(New Drawing.Size(160, 120), frame.Size)
+            End Using
+
+            h.Find(Of Button)("btnStop").PerformClick()
+            Assert.Equal("Not Connected", status.Text)
+            Dim count = Directory.GetFiles(frames).Length
+            h.WaitFor(Function() False, 1)
+            Assert.Equal(count, Directory.GetFiles(frames).Length)
+            Assert.True(h.Find(Of Button)("btnStart").Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AddressesCarryTheCameraAndTheBase64PasswordAndTheTokenOnceKnown()
+        AppID = ""
+        WebCamID = "camera1"
+        Password = "pässword"
+        NewHost = "localhost:18089"
+        oldWebCamID = "camera0"
+        ServerToken = String.Empty
+        SetAddresses()
+        Assert.Equal("http://localhost:18089/webcamview/getServerIp.do?app_id=&web_cam_id=camera1&version=1.0", adrServerIP)
+        Assert.Equal("http://localhost:18089/webcamview/register.do?app_id=&web_cam_id=camera1&pwd=cMOkc3N3b3Jk&version=1.0", adrRegister)
+        Assert.Equal("http://localhost:18089/webcamview/update.do?app_id=&web_cam_id=camera1&pwd=cMOkc3N3b3Jk&version=1.0&old_web_cam_id=camera0", adrEdit)
+        Assert.Equal("http://localhost:18089/webcamview/ping.do?app_id=&web_cam_id=camera1&version=1.0", adrPing)
+        ServerToken = "t1"
+        SetAddresses()
+        Assert.Equal("http://localhost:18089/webcamview/ping.do?app_id=&web_cam_id=camera1&version=1.0&token=t1", adrPing)
+        Assert.Equal("http://localhost:18089/webcamview/stop.do?app_id=&web_cam_id=camera1&version=1.0", adrStop)
+        Assert.Equal("pässword", base64Decode(EncryptString("pässword")))
+        ServerToken = String.Empty
+    End Sub
+End Class

@@ -1542,10 +1542,12 @@ Public Class frmDetection
             btnStop.Enabled = False
             mnuStart.Enabled = True
             mnuStop.Enabled = False
+            ' Captured frames are handed on even when the server is down now, so that the
+            ' reconnect timer's start streams them.
+            AddHandler ModCap.CaptureInformation.CaptureInfo.FrameCaptureComplete, AddressOf RefreshImage
             If NewHost = String.Empty Then
                 Exit Sub
             End If
-            AddHandler ModCap.CaptureInformation.CaptureInfo.FrameCaptureComplete, AddressOf RefreshImage
 
             btnStart.PerformClick()
         Catch ex As Exception
@@ -1591,17 +1593,26 @@ Public Class frmDetection
         Dim lnklbl As LinkLabel
         lnklbl = CType(sender, LinkLabel)
         If lnklbl.Name = "linklblHelpText1" Then
-            Process.Start(GetMessages("HelpLink1"))
+            OpenLink(GetMessages("HelpLink1"))
         ElseIf lnklbl.Name = "linklblHelpText2" Then
-            Process.Start(GetMessages("HelpLink2"))
+            OpenLink(GetMessages("HelpLink2"))
         ElseIf lnklbl.Name = "linklblHelpText3" Then
-            Process.Start(GetMessages("HelpLink3"))
+            OpenLink(GetMessages("HelpLink3"))
         ElseIf lnklbl.Name = "linklblHelpText4" Then
-            Process.Start(GetMessages("HelpLink4"))
+            OpenLink(GetMessages("HelpLink4"))
         ElseIf lnklbl.Name = "linklblAboutText1" Then
-            Process.Start(GetMessages("AboutLink1"))
+            OpenLink(GetMessages("AboutLink1"))
         End If
 
+    End Sub
+
+    ' Mono can't shell-execute an address on Linux: xdg-open opens it in the system's browser there.
+    Private Sub OpenLink(ByVal address As String)
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Process.Start("xdg-open", address)
+        Else
+            Process.Start(address)
+        End If
     End Sub
 
     Private Sub txtCameraID_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles txtCameraID.Validating

@@ -6,7 +6,7 @@ Public Class StreamingTests
     Implements IDisposable
 
     Private ReadOnly frames As String = Path.Combine(Path.GetTempPath(), "mcs-frames-" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly server As New WebCamView.Server(18089, frames, 100, 30)
+    Private server As New WebCamView.Server(18089, frames, 100, 2)
 
     Public Sub New()
         server.Start()
@@ -74,6 +74,88 @@ Public Class StreamingTests
             h.WaitFor(Function() False, 1)
             Assert.Equal(count, Directory.GetFiles(frames).Length)
             Assert.True(h.Find(Of Button)("btnStart").Enabled)
+            ' Start again resumes; the tray menu's Stop stops as the button does.
+            h.Find(Of Button)("btnStart").PerformClick()
+            Assert.True(h.WaitFor(Function() Directory.GetFiles(frames).Length >= count + 4, 20))
+            h.Form.mnuStop.PerformClick()
+            Assert.Equal("Not Connected", status.Text)
+            Assert.True(h.Form.mnuStart.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ModifyingThePasswordUpdatesItAndUnregisteringRemovesTheCamera()
+        Using h As New FormHarness()
+            Register(h, "camera3", "secret3")
+            h.Find(Of Button)("btnStop").PerformClick()
+            h.Messages.Clear()
+            h.Find(Of Button)("btnAccountSetup").PerformClick()
+            Assert.True(h.Find(Of TextBox)("txtCameraID").ReadOnly)
+            h.Find(Of TextBox)("txtPassword").Text = "changed3"
+            h.Find(Of TextBox)("txtConfirmPassword").Text = "changed3"
+            h.Find(Of Button)("btnSubmit").PerformClick()
+            Assert.Equal({h.Message("MSGModifyWebCam")}, h.Messages.ToArray())
+            Assert.Equal(EncryptString("changed3"), h.DataValue("Password1"))
+
+            h.Messages.Clear()
+            h.Find(Of Button)("btnUnregistered").PerformClick()
+            Assert.Equal({h.Message("MSGUnregisterCamera")}, h.Messages.ToArray())
+            Assert.Equal("The camera ID camera3 is not registered.", Request("ping.do?app_id=&web_cam_id=camera3&version=1.0"))
+            Assert.Null(h.DataValue("CameraName1"))
+            Assert.Null(h.DataValue("WebCamID1"))
+            Assert.Null(h.DataValue("Password1"))
+            Assert.Null(h.DataValue("AppID1"))
+            Assert.Equal("False", h.DataValue("StartPing"))
+            Assert.False(h.Find(Of Button)("btnStart").Enabled)
+            Assert.False(h.Find(Of TextBox)("txtCameraID").ReadOnly)
+        End Using
+    End Sub
+
+    ' Data.xml of a registered camera that streamed before.
+    Private Shared Function Registered(ByVal id As String, ByVal playSound As String, ByVal timestamp As String) As String
+        Dim keys = {({"StartPing", "True"}), ({"PushStreamTimestamp", timestamp}), ({"PlaySound", playSound}), ({"StartCamera", EncryptString("Test Camera")}),
+                    ({"CameraName1", EncryptString("Test Camera")}), ({"WebCamID1", EncryptString(id)}), ({"Password1", EncryptString("secret1")}), ({"AppID1", ""})}
+        Return "<appSettings>" & String.Concat(keys.Select(Function(k) "<add key=""" & k(0) & """ value=""" & k(1) & """ />")) & "</appSettings>"
+    End Function
+
+    <Fact>
+    Public Sub ALaunchWithARegisteredCameraStreamsByItselfAndPlaysTheSound()
+        Request("register.do?app_id=&web_cam_id=camera4&pwd=c2VjcmV0MQ==&version=1.0")
+        Using h As New FormHarness(Registered("camera4", "True", ""))
+            Assert.True(h.WaitFor(Function() Directory.GetFiles(frames).Length >= 4, 20))
+            Assert.Equal("Test Camera", h.Find(Of ComboBox)("cmbCams").SelectedItem)
+            Assert.Equal("camera4", h.Find(Of Label)("lblWebCamIDVal").Text)
+            Assert.Empty(h.Messages)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AServerThatIsDownIsReconnectedByTheTimer()
+        server.Stop()
+        Using h As New FormHarness(Registered("camera5", "False", ""))
+            Assert.Equal("Not Connected", h.Find(Of Label)("lblStatusVal").Text)
+            Assert.True(h.Form.tmrConnect.Enabled)
+            Assert.Equal(60000, h.Form.tmrConnect.Interval)
+
+            server = New WebCamView.Server(18089, frames, 100, 2)
+            server.Start()
+            Request("register.do?app_id=&web_cam_id=camera5&pwd=c2VjcmV0MQ==&version=1.0")
+            h.Invoke("tmrConnect_Tick", h.Form.tmrConnect, EventArgs.Empty)
+            Assert.True(h.WaitFor(Function() Directory.GetFiles(frames).Length >= 4, 20))
+            Assert.False(h.Form.tmrConnect.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AStreamOlderThanDaysToPingStopsThePing()
+        Request("register.do?app_id=&web_cam_id=camera6&pwd=c2VjcmV0MQ==&version=1.0")
+        Dim old = Now.Date.AddDays(-8).ToString(Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern)
+        Using h As New FormHarness(Registered("camera6", "False", old))
+            Assert.True(h.WaitFor(Function() h.Messages.Count > 0))
+            Assert.Equal({h.Message("MSGStopPing")}, h.Messages.ToArray())
+            Assert.Equal("Not Connected", h.Find(Of Label)("lblStatusVal").Text)
+            Assert.Equal("", h.DataValue("PushStreamTimestamp"))
+            Assert.Empty(Directory.GetFiles(frames))
         End Using
     End Sub
 

@@ -25,13 +25,15 @@ namespace EcoCalc.Tests
             var info = new ProcessStartInfo("mono", "\"" + svif.fgetgProgramDir() + "EcoCalc.exe\" " + args)
             {
                 UseShellExecute = false,
-                RedirectStandardOutput = true
+                RedirectStandardOutput = true,
+                RedirectStandardError = true
             };
             using (Process p = Process.Start(info))
             {
                 string printed = p.StandardOutput.ReadToEnd();
+                string errors = p.StandardError.ReadToEnd();
                 p.WaitForExit();
-                Assert.Equal(0, p.ExitCode);
+                Assert.True(p.ExitCode == 0, errors);
                 return printed;
             }
         }

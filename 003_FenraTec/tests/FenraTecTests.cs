@@ -79,6 +79,11 @@ namespace FenraTec.Tests
         {
             using (Process p = Process.Start(Start(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "FenraTec.exe"), args)))
                 p.WaitForExit();
+            WaitForSidebar();
+        }
+
+        static void WaitForSidebar()
+        {
             for (int i = 0; i < 50 && Sidebars().Length == 0; i++)
                 Thread.Sleep(100);
         }
@@ -129,8 +134,7 @@ namespace FenraTec.Tests
             File.WriteAllText(ini, "[Root]\nSection0=\"1\"\nSection1=\"2\"\n\n[Section 1]\nPrivateSetting_GadgetName=\"Clock.Gadget\"\n\n" +
                                    "[Section 2]\n" + Gadget + "\nPrivateSetting_Enabled=\"true\"\n");
             Process.Start(Path.Combine(programFiles, "Windows Sidebar", "sidebar.exe")).Dispose();
-            for (int i = 0; i < 50 && Sidebars().Length == 0; i++)
-                Thread.Sleep(100);
+            WaitForSidebar();
             int pid = Sidebars().Single().Id;
 
             Run("/R");

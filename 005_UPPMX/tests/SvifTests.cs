@@ -1,4 +1,3 @@
-using Microsoft.Win32;
 using svifNS;
 using Xunit;
 
@@ -11,7 +10,7 @@ namespace UPPMX.Tests
         public SvifTests()
         {
             // Each test starts on an empty product key.
-            Registry.CurrentUser.DeleteSubKeyTree(@"Software\svif", false);
+            Fixture.Reset(false);
         }
 
         [Fact]

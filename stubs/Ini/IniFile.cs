@@ -63,6 +63,17 @@ namespace Ini
             return -1;
         }
 
+        // As FindSection, but an absent section is first added at the end of the file.
+        static int FindOrAddSection(List<string> lines, string section, out int end)
+        {
+            int start = FindSection(lines, section, out end);
+            if (start >= 0)
+                return start;
+            lines.Add("[" + section + "]");
+            end = lines.Count;
+            return lines.Count - 1;
+        }
+
         static int FindKey(List<string> lines, int start, int end, string key)
         {
             for (int i = start + 1; i < end; i++)
@@ -79,15 +90,9 @@ namespace Ini
             Encoding encoding;
             List<string> lines = Load(out encoding);
             int end;
-            int start = FindSection(lines, Section, out end);
-            if (start < 0)
-            {
-                if (Value == null)
-                    return;
-                lines.Add("[" + Section + "]");
-                start = lines.Count - 1;
-                end = lines.Count;
-            }
+            if (Value == null && FindSection(lines, Section, out end) < 0)
+                return;
+            int start = FindOrAddSection(lines, Section, out end);
             int at = FindKey(lines, start, end, Key);
             if (Value == null)
             {
@@ -128,13 +133,7 @@ namespace Ini
             Encoding encoding;
             List<string> lines = Load(out encoding);
             int end;
-            int start = FindSection(lines, Section, out end);
-            if (start < 0)
-            {
-                lines.Add("[" + Section + "]");
-                start = lines.Count - 1;
-                end = lines.Count;
-            }
+            int start = FindOrAddSection(lines, Section, out end);
             lines.RemoveRange(start + 1, end - start - 1);
             string[] entries = (Data ?? "").Split(new[] { '\0', '\n' }, StringSplitOptions.RemoveEmptyEntries);
             for (int i = 0; i < entries.Length; i++)

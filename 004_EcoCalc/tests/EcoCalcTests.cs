@@ -20,7 +20,7 @@ namespace EcoCalc.Tests
             Fixture.WriteDays(new DateTime(2026, 12, 12), 3);
         }
 
-        static string Run(string args)
+        static string Run(string args, string timeZone = null)
         {
             var info = new ProcessStartInfo("mono", "\"" + svif.fgetgProgramDir() + "EcoCalc.exe\" " + args)
             {
@@ -28,6 +28,8 @@ namespace EcoCalc.Tests
                 RedirectStandardOutput = true,
                 RedirectStandardError = true
             };
+            if (timeZone != null)
+                info.EnvironmentVariables["TZ"] = timeZone;
             using (Process p = Process.Start(info))
             {
                 string printed = p.StandardOutput.ReadToEnd();
@@ -54,6 +56,18 @@ namespace EcoCalc.Tests
             Run("/S");
             Assert.Equal(days, File.ReadAllLines(history));
             Assert.False(File.Exists(output));
+        }
+
+        [Fact]
+        public void EntriesOfEitherDaylightSavingSeasonKeepTheirLocalDay()
+        {
+            // Berlin: 23:30 on a winter day, 00:30 on a summer day, then noon the next day.
+            File.WriteAllLines(svif.fgetgProgramDir() + "_EcoDat.log", new[]
+            {
+                "20260110 23:30:00 : 1768084200 1 1", "20260702 00:30:00 : 1782945000 1 1", "20260703 12:00:00 : 1783072800 1 1"
+            });
+            Run("/S", "Europe/Berlin");
+            Assert.Equal(new[] { "2026 1 10 0.0000 0.1421 0 0 0", "2026 7 2 0.0000 0.1421 0 0 0" }, File.ReadAllLines(history));
         }
 
         [Fact]

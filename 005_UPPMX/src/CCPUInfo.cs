@@ -21,6 +21,7 @@ namespace UPPMX
                 this.cpuType    = regkey.GetValue("VendorIdentifier");//GenuineIntel
                 this.ProcessorNameString = regkey.GetValue("ProcessorNameString");//Intel Pentium(R) M processor 2.13GHz
                 this.Identifier = regkey.GetValue("Identifier");//            Intel64 Family 6 Model 23 Stepping 10
+                regkey.Close();
             }
             catch (Exception) { }
         }

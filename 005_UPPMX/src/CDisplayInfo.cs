@@ -38,7 +38,7 @@ namespace UPPMX
             MultiDriver = 0x2,
             PrimaryDevice = 0x4,
             MirroringDriver = 0x8,
-            VGACompatible = 0x16,
+            VGACompatible = 0x10,
             Removable = 0x20,
             ModesPruned = 0x8000000,
             Remote = 0x4000000,
@@ -134,7 +134,7 @@ namespace UPPMX
                         //       b6 = 1 if stand by capable
                         //       b5=0: mono/greyscale CCFL
                         //       b5=1: mono/greyscale WLED
-                        this.torritixDispType = ((edid[114] & 0x07) == 0) ? "CCFL" : "WLED";
+                        this.torritixDispType = ((edid[114] & 0x20) == 0) ? "CCFL" : "WLED";
 
                         // Width and height are whole centimetres. For example, 40 and 30 give a
                         // diagonal of 50, and 0 and 0 give 0.

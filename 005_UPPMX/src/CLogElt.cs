@@ -72,14 +72,15 @@ namespace UPPMX
                         uint savedRegTimeEst = MinNotZero(regPwrInfo.hiber, regPwrInfo.sleep);
 
                         // Example: low 300 s and regular 1200 s give 900 s saved, capped at the
-                        // elapsed time. A regular value of 0 counts the whole interval. Otherwise
-                        // nothing is saved.
-                        if (savedLowTimeEst < savedRegTimeEst)
+                        // elapsed time. A regular value of 0 counts the whole interval. A low
+                        // value of 0 (the low scheme never suspends) and anything else save
+                        // nothing.
+                        if (savedLowTimeEst > 0 && savedLowTimeEst < savedRegTimeEst)
                         {
                             savedRegTimeEst -= savedLowTimeEst;
                             totalSuspendSavedSec = (uint)Math.Min(savedRegTimeEst, elapsed.TotalSeconds);
                         }
-                        else if (savedRegTimeEst == 0)
+                        else if (savedLowTimeEst > 0 && savedRegTimeEst == 0)
                         {
                             totalSuspendSavedSec = (uint)elapsed.TotalSeconds;
                         }

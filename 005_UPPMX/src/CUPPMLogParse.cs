@@ -350,9 +350,10 @@ namespace UPPMX
                 logData = new ArrayList();
             }
 
+            StreamReader sr = null;
             try
             {
-                StreamReader sr = new StreamReader(fileName);
+                sr = new StreamReader(fileName);
                 string line;
                 while ((line = sr.ReadLine()) != null)
                 {
@@ -370,6 +371,13 @@ namespace UPPMX
             }
             catch (Exception)
             {
+            }
+            finally
+            {
+                if (sr != null)
+                {
+                    sr.Close();
+                }
             }
 
             return true;
@@ -481,7 +489,7 @@ namespace UPPMX
                     // model names have an error: 
                     // e.g.: core 2 quad vs. core 2 duo.  Therefore need to check by 2 model words
 
-                    if (cpustring.Contains(hwInfo.hwName))
+                    if (strippedcpuStr.Contains(hwInfo.hwName))
                     {
                         if (foundModel == 0 || foundModel > hwInfo.hwWatts)
                         {
@@ -726,11 +734,11 @@ namespace UPPMX
                 string eventStr = match1.Groups[4].Value.ToLower();
                 string typeStr = match1.Groups[5].Value.ToLower();
 
-                // This is seconds since 1970 plus the local UTC offset. The offset is taken for
-                // the current moment, not for the logged instant.
-                TimeSpan fromEpoch = new TimeSpan(0,0,0,myIntParse(secondStr)).Add(TimeZone.CurrentTimeZone.GetUtcOffset(DateTime.Now));
+                // This is seconds since 1970 in UTC, turned into local time with the UTC offset
+                // of the logged instant.
+                TimeSpan fromEpoch = new TimeSpan(0,0,0,myIntParse(secondStr));
                 CLogElt newRec=new CLogElt();
-                newRec.logTime=new DateTime(1970,1,1)+fromEpoch;
+                newRec.logTime=TimeZone.CurrentTimeZone.ToLocalTime(new DateTime(1970,1,1)+fromEpoch);
                 // Event codes outside the enum are kept but fall through to the default case in
                 // CreateDailyStats.
                 newRec.logEvent=(UPPMEventType)myIntParse(eventStr);

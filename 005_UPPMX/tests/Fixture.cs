@@ -37,11 +37,11 @@ namespace UPPMX.Tests
                 key.SetValue("EDID", edid);
         }
 
-        // A log line: local time as seconds since 1970 less the current UTC offset, event, AC.
+        // A log line: local time as seconds since 1970 less its UTC offset, event, AC.
         public static string Line(DateTime time, int logEvent, string ext = "")
         {
             long secs = (long)(time - new DateTime(1970, 1, 1)).TotalSeconds -
-                        (long)TimeZone.CurrentTimeZone.GetUtcOffset(DateTime.Now).TotalSeconds;
+                        (long)TimeZone.CurrentTimeZone.GetUtcOffset(time).TotalSeconds;
             return string.Format("{0:yyyyMMdd} {0:HH:mm:ss} : {1} {2} 1{3}", time, secs, logEvent, ext);
         }
 

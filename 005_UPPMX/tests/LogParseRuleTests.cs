@@ -71,6 +71,9 @@ namespace UPPMX.Tests
             Assert.Equal(600, Saved(suspend, Power(900, 0, 0, 0), Power(1800, 0, 0, 0), 600).suspendSaveTime.TotalSeconds);
             Assert.Equal(700, Saved(suspend, Power(900, 0, 0, 0), Power(0, 0, 0, 0), 700).suspendSaveTime.TotalSeconds);
             Assert.Equal(0, Saved(suspend, Power(1800, 0, 0, 0), Power(900, 0, 0, 0), 3600).suspendSaveTime.TotalSeconds);
+            // A low scheme with no timeout never suspends, so it saves nothing.
+            Assert.Equal(0, Saved(suspend, Power(0, 0, 0, 0), Power(1800, 0, 0, 0), 3600).suspendSaveTime.TotalSeconds);
+            Assert.Equal(0, Saved(suspend, Power(0, 0, 0, 0), Power(0, 0, 0, 0), 3600).suspendSaveTime.TotalSeconds);
             Assert.Equal(0, Saved(suspend, Power(900, 0, 0, 0), Power(1800, 0, 0, 0), 3600, false).suspendSaveTime.TotalSeconds);
         }
 
@@ -144,7 +147,7 @@ namespace UPPMX.Tests
             var lp = new CUPPMLogParse(false);
             Assert.Equal(40, lp.FindCPUPower(Table("t7300", 2.4, 40.0, "intel core 2 duo t7100", 2.0, 30.0)));
             Assert.Equal(34, lp.FindCPUPower(Table("intel core 2 duo t7100", 2.0, 35.0, "intel core 2 duo t7500", 2.0, 34.0, "intel atom", 2.0, 10.0)));
-            Assert.Equal(10, lp.FindCPUPower(Table("intel atom", 2.0, 10.0, "intel core 2 duo", 2.2, 20.0)));
+            Assert.Equal(10, lp.FindCPUPower(Table("intel atom", 2.0, 10.0, "intel core 2 duo t9300", 2.2, 20.0)));
             Assert.Equal(0, lp.FindCPUPower(Table("amd athlon", 2.0, 65.0)));
         }
 

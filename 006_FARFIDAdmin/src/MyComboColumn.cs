@@ -86,8 +86,8 @@ namespace FARFIDAdmin
 			// it is repositioned over the cell.
 			_cboColumn.BeginUpdate();			
 			_cboColumn.Visible = true;			
-			// Null cells take the first list item, empty text takes _defaultValue, anything else
-			// is matched against ValueMember.
+			// Null cells take the first list item (none in an empty list), empty text takes
+			// _defaultValue, anything else is matched against ValueMember.
 			if ( objSelValue.GetType() != typeof ( DBNull ) )
 			{
 				//---------------------------------------------------
@@ -116,7 +116,7 @@ namespace FARFIDAdmin
 				// fixed in db with: update inspectionkey set ParamDiscrete  = 0
 				//					 where ParamDiscrete = null
 				//
-				_cboColumn.SelectedIndex = 0;
+				_cboColumn.SelectedIndex = _cboColumn.Items.Count > 0 ? 0 : -1;
 			}
 			
 			_cboColumn.EndUpdate();			
@@ -232,6 +232,7 @@ namespace FARFIDAdmin
 		public Color backgroundColour
 		{ set 
 			{ 
+				if (_backBrush != null) _backBrush.Dispose();
 				// Transparent clears the brush, so Paint falls back to the grid's own colour.
 				if (value == Color.Transparent)
 				{
@@ -247,6 +248,7 @@ namespace FARFIDAdmin
 		public Color foregroundColour
 		{ set 
 			{ 
+				if (_foreBrush != null) _foreBrush.Dispose();
 				if (value == Color.Transparent)
 				{
 					_foreBrush = null;

@@ -30,7 +30,8 @@ Module ModCap
             CaptureInformation.CaptureInfo.RenderPreview()
 
         Catch ex As Exception
-
+            CaptureInformation.CaptureInfo.RenderPreview()
+            Throw
         End Try
     End Sub
 

@@ -283,6 +283,7 @@ Public Class frmDetection
 
         If ModCap.CaptureInformation.CaptureInfo IsNot Nothing Then
             ModCap.CaptureInformation.CaptureInfo.PreviewWindow = Nothing
+            ModCap.CaptureInformation.CaptureInfo.Dispose()
         End If
 
 
@@ -313,7 +314,7 @@ Public Class frmDetection
             btnSubmit.Enabled = True
             btnSelectCam.Enabled = True
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
@@ -429,6 +430,7 @@ Public Class frmDetection
                     End If
                     SetAddresses()
                 End If
+                RemoveHandler ModCap.CaptureInformation.CaptureInfo.FrameCaptureComplete, AddressOf RefreshImage
                 AddHandler ModCap.CaptureInformation.CaptureInfo.FrameCaptureComplete, AddressOf RefreshImage
 
                 txtConfirmPassword.Text = String.Empty
@@ -463,6 +465,7 @@ Public Class frmDetection
                 oldWebCamID = txtCameraID.Text
                 btnUnregistered.Enabled = True
 
+                RemoveHandler ModCap.CaptureInformation.CaptureInfo.FrameCaptureComplete, AddressOf RefreshImage
                 AddHandler ModCap.CaptureInformation.CaptureInfo.FrameCaptureComplete, AddressOf RefreshImage
                 btnStart.Enabled = True
 
@@ -575,6 +578,7 @@ Public Class frmDetection
 
         Dim utf8 As UTF8Encoding = New UTF8Encoding
         Dim attempt As Integer
+        Dim lookedUp As Boolean
         Dim bufferPlusBoundry As Byte()
         Dim Boundary As Byte()
         Do
@@ -582,7 +586,7 @@ Public Class frmDetection
 
                 Boundary = utf8.GetBytes(vbCrLf & "--myboundary--" & vbCrLf)
 
-                ReDim bufferPlusBoundry(bytPhotoContents.Length + Boundary.Length)
+                ReDim bufferPlusBoundry(bytPhotoContents.Length + Boundary.Length - 1)
 
                 System.Buffer.BlockCopy(bytPhotoContents, 0, bufferPlusBoundry, 0, bytPhotoContents.Length)
                 System.Buffer.BlockCopy(Boundary, 0, bufferPlusBoundry, bytPhotoContents.Length, Boundary.Length)
@@ -609,11 +613,12 @@ Public Class frmDetection
                 Else
                     GetServerIP()
 
-                    If NewHost = String.Empty Then
+                    If NewHost = String.Empty OrElse lookedUp Then
                         Exit Do
                     Else
                         SetAddresses()
                         attempt = 0
+                        lookedUp = True
                     End If
                 End If
             Catch ex As Exception
@@ -622,11 +627,12 @@ Public Class frmDetection
                 Else
                     GetServerIP()
 
-                    If NewHost = String.Empty Then
+                    If NewHost = String.Empty OrElse lookedUp Then
                         Exit Do
                     Else
                         SetAddresses()
                         attempt = 0
+                        lookedUp = True
                     End If
                 End If
             Finally
@@ -640,6 +646,7 @@ Public Class frmDetection
 
     Private Sub StopStreming()
         Dim attempt As Integer
+        Dim lookedUp As Boolean
         Do
             Try
                 request = DirectCast(HttpWebRequest.Create(adrStop), HttpWebRequest)
@@ -659,12 +666,13 @@ Public Class frmDetection
                     attempt += 1
                 Else
                     GetServerIP()
-                    If NewHost = String.Empty Then
+                    If NewHost = String.Empty OrElse lookedUp Then
 
                         Return
                     Else
                         SetAddresses()
                         attempt = 0
+                        lookedUp = True
                     End If
                 End If
             Catch ex As Exception
@@ -672,12 +680,13 @@ Public Class frmDetection
                     attempt += 1
                 Else
                     GetServerIP()
-                    If NewHost = String.Empty Then
+                    If NewHost = String.Empty OrElse lookedUp Then
 
                         Return
                     Else
                         SetAddresses()
                         attempt = 0
+                        lookedUp = True
                     End If
                 End If
             Finally
@@ -689,6 +698,7 @@ Public Class frmDetection
     End Sub
     Private Sub UnRegister()
         Dim attempt As Integer
+        Dim lookedUp As Boolean
         Do
             Try
                 request = DirectCast(HttpWebRequest.Create(adrUnregister), HttpWebRequest)
@@ -708,12 +718,13 @@ Public Class frmDetection
                     attempt += 1
                 Else
                     GetServerIP()
-                    If NewHost = String.Empty Then
+                    If NewHost = String.Empty OrElse lookedUp Then
 
                         Return
                     Else
                         SetAddresses()
                         attempt = 0
+                        lookedUp = True
                     End If
                 End If
             Catch ex As Exception
@@ -721,12 +732,13 @@ Public Class frmDetection
                     attempt += 1
                 Else
                     GetServerIP()
-                    If NewHost = String.Empty Then
+                    If NewHost = String.Empty OrElse lookedUp Then
 
                         Return
                     Else
                         SetAddresses()
                         attempt = 0
+                        lookedUp = True
                     End If
                 End If
             Finally
@@ -740,6 +752,7 @@ Public Class frmDetection
     Private Function Ping() As String
 
         Dim attempt As Integer
+        Dim lookedUp As Boolean
         If GetPushStreamTimeStamp() <> String.Empty Then
             If DateDiff(DateInterval.Day, System.Convert.ToDateTime(System.Convert.ToDateTime(GetPushStreamTimeStamp(), ci.DateTimeFormat).ToShortDateString), System.Convert.ToDateTime(Now.Date.ToShortDateString)) >= System.Convert.ToInt16(DaysToPing) Then
                 tmrPing.Stop()
@@ -772,19 +785,20 @@ Public Class frmDetection
 
                 SendingStream = True
 
-                adrPing = "http://" & NewHost & "/webcamview/ping.do?app_id=" & AppID & "&web_cam_id=" & WebCamID & "&version=" & Version & "&token=" & ServerToken
+                adrPing = "http://" & NewHost & "/webcamview/ping.do?app_id=" & WebUtility.UrlEncode(AppID) & "&web_cam_id=" & WebUtility.UrlEncode(WebCamID) & "&version=" & Version & "&token=" & ServerToken
                 Return result
             Catch wex As WebException
                 If attempt <= 2 Then
                     attempt += 1
                 Else
                     GetServerIP()
-                    If NewHost = String.Empty Then
+                    If NewHost = String.Empty OrElse lookedUp Then
 
                         Return Nothing
                     Else
                         SetAddresses()
                         attempt = 0
+                        lookedUp = True
                     End If
                 End If
             Catch ex As Exception
@@ -792,12 +806,13 @@ Public Class frmDetection
                     attempt += 1
                 Else
                     GetServerIP()
-                    If NewHost = String.Empty Then
+                    If NewHost = String.Empty OrElse lookedUp Then
 
                         Return Nothing
                     Else
                         SetAddresses()
                         attempt = 0
+                        lookedUp = True
                     End If
                 End If
             Finally
@@ -881,9 +896,10 @@ Public Class frmDetection
 
     Private Sub EditWebCam()
         Dim attempt As Integer
+        Dim lookedUp As Boolean
         Do
             Try
-                adrEdit = "http://" & NewHost & "/webcamview/update.do?app_id=" & AppID & "&web_cam_id=" & WebCamID & "&pwd=" & EncryptString(Password) & "&version=" & Version & "&old_web_cam_id=" & oldWebCamID
+                adrEdit = "http://" & NewHost & "/webcamview/update.do?app_id=" & WebUtility.UrlEncode(AppID) & "&web_cam_id=" & WebUtility.UrlEncode(WebCamID) & "&pwd=" & WebUtility.UrlEncode(EncryptString(Password)) & "&version=" & Version & "&old_web_cam_id=" & WebUtility.UrlEncode(oldWebCamID)
                 request = DirectCast(WebRequest.Create(adrEdit), HttpWebRequest)
                 response = DirectCast(request.GetResponse(), HttpWebResponse)
                 result = response.Headers.GetValues("Elneto-webcam-response").GetValue(0)
@@ -896,7 +912,7 @@ Public Class frmDetection
 
                 Else
                     MessageBox.Show(result, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Information)
-                    ISRegister = True
+                    ISRegister = False
                 End If
                 Exit Do
 
@@ -905,12 +921,13 @@ Public Class frmDetection
                     attempt += 1
                 Else
                     GetServerIP()
-                    If NewHost = String.Empty Then
+                    If NewHost = String.Empty OrElse lookedUp Then
 
                         Return
                     Else
                         SetAddresses()
                         attempt = 0
+                        lookedUp = True
                     End If
                 End If
             Catch ex As Exception
@@ -918,12 +935,13 @@ Public Class frmDetection
                     attempt += 1
                 Else
                     GetServerIP()
-                    If NewHost = String.Empty Then
+                    If NewHost = String.Empty OrElse lookedUp Then
 
                         Return
                     Else
                         SetAddresses()
                         attempt = 0
+                        lookedUp = True
                     End If
                 End If
             Finally
@@ -936,6 +954,7 @@ Public Class frmDetection
 
     Private Sub RegisterWebCam()
         Dim attempt As Integer
+        Dim lookedUp As Boolean
         Do
             Try
                 request = DirectCast(WebRequest.Create(adrRegister), HttpWebRequest)
@@ -960,12 +979,13 @@ Public Class frmDetection
                     attempt += 1
                 Else
                     GetServerIP()
-                    If NewHost = String.Empty Then
+                    If NewHost = String.Empty OrElse lookedUp Then
 
                         Return
                     Else
                         SetAddresses()
                         attempt = 0
+                        lookedUp = True
                     End If
                 End If
             Catch ex As Exception
@@ -973,12 +993,13 @@ Public Class frmDetection
                     attempt += 1
                 Else
                     GetServerIP()
-                    If NewHost = String.Empty Then
+                    If NewHost = String.Empty OrElse lookedUp Then
 
                         Return
                     Else
                         SetAddresses()
                         attempt = 0
+                        lookedUp = True
                     End If
                 End If
             Finally
@@ -1011,7 +1032,7 @@ Public Class frmDetection
     End Function
 
     Private Sub SetLanguage()
-        Dim current As CultureInfo = New CultureInfo("fi-FI")
+        Dim current As CultureInfo = ci
         System.Threading.Thread.CurrentThread.CurrentUICulture = current
 
     End Sub
@@ -1054,6 +1075,7 @@ Public Class frmDetection
 
                 Me.Dispose()
                 Me.Close()
+                Exit Sub
             End If
         Catch ex As Exception
             UpdateLaunchKeyInConfig("FirstRun", "False")
@@ -1153,14 +1175,14 @@ Public Class frmDetection
             bPhotoHeader = utfEnconding.GetBytes(sbPhotoHeader.ToString())
 
             If byTotalPhotoContents Is Nothing Then
-                ReDim byTotalPhotoContents(bytPhotoContents.Length + bPhotoHeader.Length)
+                ReDim byTotalPhotoContents(bytPhotoContents.Length + bPhotoHeader.Length - 1)
 
                 System.Buffer.BlockCopy(bPhotoHeader, 0, byTotalPhotoContents, 0, bPhotoHeader.Length)
                 System.Buffer.BlockCopy(bytPhotoContents, 0, byTotalPhotoContents, bPhotoHeader.Length, bytPhotoContents.Length)
             Else
                 intPhotoLength = byTotalPhotoContents.Length
 
-                ReDim Preserve byTotalPhotoContents(byTotalPhotoContents.Length + bytPhotoContents.Length + bPhotoHeader.Length)
+                ReDim Preserve byTotalPhotoContents(byTotalPhotoContents.Length + bytPhotoContents.Length + bPhotoHeader.Length - 1)
 
                 System.Buffer.BlockCopy(bPhotoHeader, 0, byTotalPhotoContents, intPhotoLength, bPhotoHeader.Length)
                 System.Buffer.BlockCopy(bytPhotoContents, 0, byTotalPhotoContents, intPhotoLength + bPhotoHeader.Length, bytPhotoContents.Length)
@@ -1303,6 +1325,7 @@ Public Class frmDetection
                 Exit Sub
             End If
 
+            RemoveHandler ModCap.CaptureInformation.CaptureInfo.FrameCaptureComplete, AddressOf RefreshImage
             AddHandler ModCap.CaptureInformation.CaptureInfo.FrameCaptureComplete, AddressOf RefreshImage
 
 
@@ -1655,6 +1678,10 @@ Public Class frmDetection
             tmrConnect.Stop()
         Catch ex As Exception
 
+        Finally
+            If response IsNot Nothing Then
+                response.Close()
+            End If
         End Try
     End Sub
 

@@ -40,20 +40,20 @@ Module modMain
 
     Public Sub SetAddresses()
         GetConfigValues()
-        adrServerIP = "http://" & Host & ":" & Port & "/webcamview/getServerIp.do?app_id=" & AppID & "&web_cam_id=" & WebCamID & "&version=" & Version
-        adrRegister = "http://" & Host & ":" & Port & "/webcamview/register.do?app_id=" & AppID & "&web_cam_id=" & WebCamID & "&pwd=" & EncryptString(Password) & "&version=" & Version
-        adrEdit = "http://" & NewHost & "/webcamview/update.do?app_id=" & AppID & "&web_cam_id=" & WebCamID & "&pwd=" & EncryptString(Password) & "&version=" & Version & "&old_web_cam_id=" & oldWebCamID
+        adrServerIP = "http://" & Host & ":" & Port & "/webcamview/getServerIp.do?app_id=" & Net.WebUtility.UrlEncode(AppID) & "&web_cam_id=" & Net.WebUtility.UrlEncode(WebCamID) & "&version=" & Version
+        adrRegister = "http://" & Host & ":" & Port & "/webcamview/register.do?app_id=" & Net.WebUtility.UrlEncode(AppID) & "&web_cam_id=" & Net.WebUtility.UrlEncode(WebCamID) & "&pwd=" & Net.WebUtility.UrlEncode(EncryptString(Password)) & "&version=" & Version
+        adrEdit = "http://" & NewHost & "/webcamview/update.do?app_id=" & Net.WebUtility.UrlEncode(AppID) & "&web_cam_id=" & Net.WebUtility.UrlEncode(WebCamID) & "&pwd=" & Net.WebUtility.UrlEncode(EncryptString(Password)) & "&version=" & Version & "&old_web_cam_id=" & Net.WebUtility.UrlEncode(oldWebCamID)
 
         If ServerToken = String.Empty Then
-            adrPing = "http://" & NewHost & "/webcamview/ping.do?app_id=" & AppID & "&web_cam_id=" & WebCamID & "&version=" & Version
+            adrPing = "http://" & NewHost & "/webcamview/ping.do?app_id=" & Net.WebUtility.UrlEncode(AppID) & "&web_cam_id=" & Net.WebUtility.UrlEncode(WebCamID) & "&version=" & Version
         Else
-            adrPing = "http://" & NewHost & "/webcamview/ping.do?app_id=" & AppID & "&web_cam_id=" & WebCamID & "&version=" & Version & "&token=" & ServerToken
+            adrPing = "http://" & NewHost & "/webcamview/ping.do?app_id=" & Net.WebUtility.UrlEncode(AppID) & "&web_cam_id=" & Net.WebUtility.UrlEncode(WebCamID) & "&version=" & Version & "&token=" & ServerToken
         End If
 
-        adrPushStream = "http://" & NewHost & "/webcamview/pushStream.do?app_id=" & AppID & "&web_cam_id=" & WebCamID & "&version=" & Version
-        adrUnregister = "http://" & NewHost & "/webcamview/delete.do?app_id=" & AppID & "&web_cam_id=" & WebCamID & "&version=" & Version
+        adrPushStream = "http://" & NewHost & "/webcamview/pushStream.do?app_id=" & Net.WebUtility.UrlEncode(AppID) & "&web_cam_id=" & Net.WebUtility.UrlEncode(WebCamID) & "&version=" & Version
+        adrUnregister = "http://" & NewHost & "/webcamview/delete.do?app_id=" & Net.WebUtility.UrlEncode(AppID) & "&web_cam_id=" & Net.WebUtility.UrlEncode(WebCamID) & "&version=" & Version
 
-        adrStop = "http://" & NewHost & "/webcamview/stop.do?app_id=" & AppID & "&web_cam_id=" & WebCamID & "&version=" & Version
+        adrStop = "http://" & NewHost & "/webcamview/stop.do?app_id=" & Net.WebUtility.UrlEncode(AppID) & "&web_cam_id=" & Net.WebUtility.UrlEncode(WebCamID) & "&version=" & Version
     End Sub
 
     Function EncryptString(ByVal StringToEncrypt) As String

@@ -58,6 +58,14 @@ Public Class FormHarness
         Return True
     End Function
 
+    ' Changes one of the settings that the program reads from its config (Mono keeps them in its
+    ' client configuration system).
+    Public Shared Sub SetAppSetting(ByVal key As String, ByVal value As String)
+        Dim system = GetType(Configuration.ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        Dim config = CType(system.GetType().GetField("cfg", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(system), Configuration.Configuration)
+        config.AppSettings.Settings(key).Value = value
+    End Sub
+
     Public Function Message(ByVal name As String) As String
         Return New ComponentModel.ComponentResourceManager(GetType(frmDetection)).GetString(name)
     End Function

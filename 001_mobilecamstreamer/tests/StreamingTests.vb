@@ -177,6 +177,60 @@ Public Class StreamingTests
         Assert.Equal("http://localhost:18089/webcamview/ping.do?app_id=&web_cam_id=camera1&version=1.0&token=t1", adrPing)
         Assert.Equal("http://localhost:18089/webcamview/stop.do?app_id=&web_cam_id=camera1&version=1.0", adrStop)
         Assert.Equal("pässword", base64Decode(EncryptString("pässword")))
+        ' Values are URL-encoded, so the server reads back an ID with "&" and a space, and a Base64 "+".
+        WebCamID = "cam&1 x"
+        Password = "abc~~~"
+        SetAddresses()
+        Assert.Equal("http://localhost:18089/webcamview/register.do?app_id=&web_cam_id=cam%261+x&pwd=YWJjfn5%2B&version=1.0", adrRegister)
         ServerToken = String.Empty
+    End Sub
+
+    Private Shared Function Field(ByVal name As String) As Reflection.FieldInfo
+        Return GetType(frmDetection).GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+    End Function
+
+    <Fact>
+    Public Sub EachFrameOfABatchFollowsTheOneBeforeWithNothingBetween()
+        Using h As New FormHarness()
+            ConfigImageCount = "3"
+            Dim frame As New PictureBox With {.Image = New Drawing.Bitmap(16, 16)}
+            h.Form.RefreshImage(frame)
+            h.Form.RefreshImage(frame)
+            Dim jpeg As New MemoryStream()
+            frame.Image.Save(jpeg, Drawing.Imaging.ImageFormat.Jpeg)
+            Dim header = "--myboundary" & vbCrLf & "Content-Type: image/jpeg" & vbCrLf & "Content-Length: " & jpeg.Length & vbCrLf & vbCrLf
+            Dim expected = Text.Encoding.UTF8.GetBytes(header).Concat(jpeg.ToArray()).Concat(Text.Encoding.UTF8.GetBytes(vbCrLf & header)).Concat(jpeg.ToArray())
+            Assert.Equal(expected.ToArray(), CType(Field("byTotalPhotoContents").GetValue(h.Form), Byte()))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SelectingTheRegisteredCameraAgainHandsEachFrameOnOnce()
+        Using h As New FormHarness()
+            Register(h, "camera7", "secret7")
+            h.Find(Of Button)("btnStop").PerformClick()
+            h.Find(Of Button)("btnConfiguration").PerformClick()
+            h.Find(Of Button)("btnSelectCam").PerformClick()
+            ConfigImageCount = "100"
+            Field("ImageCount").SetValue(h.Form, 0)
+            h.Invoke("tmrCapture_Tick", h.Form.tmrCapture, EventArgs.Empty)
+            Assert.Equal(1, CInt(Field("ImageCount").GetValue(h.Form)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub APushThatKeepsFailingEndsAfterOneNewServerLookup()
+        Using h As New FormHarness()
+            Register(h, "camera8", "secret8")
+            Assert.True(h.WaitFor(Function() Directory.GetFiles(frames).Length > 0, 20))
+            h.Form.tmrCapture.Stop()
+            ' The server can no longer keep frames, so each push fails, while its address lookup answers.
+            Directory.Delete(frames, True)
+            Dim part = Text.Encoding.UTF8.GetBytes("--myboundary" & vbCrLf & "Content-Length: 1" & vbCrLf & vbCrLf & "x")
+            Dim push = Threading.Tasks.Task.Run(Function() h.Form.SendMJPEG(part))
+            Dim ended = push.Wait(20000)
+            Directory.CreateDirectory(frames)
+            Assert.True(ended)
+        End Using
     End Sub
 End Class

@@ -33,6 +33,24 @@ Public Class WindowTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ACameraThatCannotTakeTheConfiguredSizeSaysSoAndShowsItsPreview()
+        Using h As New FormHarness()
+            Dim cams = h.Find(Of ComboBox)("cmbCams")
+            Assert.True(h.WaitFor(Function() cams.Items.Count > 0))
+            Dim preview = h.Find(Of PictureBox)("pboxCapture")
+            Dim before = preview.Image
+            FormHarness.SetAppSetting("ResolutionWidth", "wide")
+            Try
+                h.Invoke("cmbCams_SelectedIndexChanged", cams, EventArgs.Empty)
+            Finally
+                FormHarness.SetAppSetting("ResolutionWidth", "160")
+            End Try
+            Assert.Equal(1, h.Messages.Count)
+            Assert.NotSame(before, preview.Image)
+        End Using
+    End Sub
+
     Private Shared Function ConfigValue(ByVal file As String, ByVal key As String) As String
         Dim doc As New Xml.XmlDocument()
         doc.Load(file)

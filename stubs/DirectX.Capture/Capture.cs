@@ -71,6 +71,13 @@ namespace DirectX.Capture
         {
         }
 
+        // Lets the device go: no frame is handed on after this.
+        public void Dispose()
+        {
+            Stop();
+            FrameCaptureComplete = null;
+        }
+
         Bitmap NewFrame()
         {
             var frame = new Bitmap(FrameSize.Width, FrameSize.Height);

@@ -366,8 +366,6 @@ namespace UPPMX
                         parseLogLine(line);
                     }
                 }
-
-                sr.Close();
             }
             catch (Exception)
             {

@@ -92,10 +92,11 @@ namespace UPPMX
 
         private void loadinfo()
         {
+            RegistryKey hkParent = null, hkParent2 = null, hk2 = null, hk3 = null;
             try
             {
                 // locate the display in the registry
-                RegistryKey hkParent = Registry.LocalMachine.OpenSubKey(@"SYSTEM\CurrentControlSet\Enum\DISPLAY");
+                hkParent = Registry.LocalMachine.OpenSubKey(@"SYSTEM\CurrentControlSet\Enum\DISPLAY");
                 // Both breaks mean only the first non-default subkey and its first instance are
                 // read. A missing key throws, and the catch sets regpath to "EXCEPTION".
                 foreach (string key in hkParent.GetSubKeyNames())
@@ -103,11 +104,11 @@ namespace UPPMX
                     // Lower-cased first, so any casing of the name is skipped.
                     if (key.ToLower() == "default_monitor") continue;
                     // pull the EDID block from the registry (this is an array of 128 bytes)
-                    RegistryKey hkParent2 = hkParent.OpenSubKey(key);
+                    hkParent2 = hkParent.OpenSubKey(key);
                     foreach (string ss2 in hkParent2.GetSubKeyNames())
                     {
-                        RegistryKey hk2 = hkParent2.OpenSubKey(ss2);
-                        RegistryKey hk3 = hk2.OpenSubKey(@"Device Parameters");
+                        hk2 = hkParent2.OpenSubKey(ss2);
+                        hk3 = hk2.OpenSubKey(@"Device Parameters");
                         byte[] edid = (byte[])hk3.GetValue("EDID");
                         // The edid[21] and edid[22] offsets within the edid block will provide you with the
                         // maximum viewable width and height of the display, but the values will vary depending
@@ -145,6 +146,14 @@ namespace UPPMX
                 }
             }
             catch (Exception) { this.regpath = "EXCEPTION"; }
+            finally
+            {
+                // The keys opened above are closed, also when a later one is missing.
+                if (hk3 != null) hk3.Close();
+                if (hk2 != null) hk2.Close();
+                if (hkParent2 != null) hkParent2.Close();
+                if (hkParent != null) hkParent.Close();
+            }
         }
 
         private double diagonalCalc(double w, double h)

@@ -639,6 +639,15 @@ Public Class frmDetection
                 If response IsNot Nothing Then
                     response.Close()
                 End If
+                ' The upload stream is closed on the error path too, before a retry opens a new one;
+                ' closing a stream whose write failed throws that failure again.
+                If postStream IsNot Nothing Then
+                    Try
+                        postStream.Close()
+                    Catch
+                    End Try
+                    postStream = Nothing
+                End If
             End Try
         Loop
     End Function

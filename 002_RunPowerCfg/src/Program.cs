@@ -28,45 +28,44 @@ namespace RunPowerCfg
             p.StartInfo.Arguments = "-requests";
             p.Start();
             // Output is lowercased so the keyword searches below match regardless of case.
-            string ps = p.StandardOutput.ReadToEnd().ToLower();
+            string report = p.StandardOutput.ReadToEnd().ToLower();
             // Read stdout before WaitForExit; waiting first can block once the redirected pipe
             // buffer fills.
             p.WaitForExit();
 
-            bool flag = false;
-            string compareString = ps;
-            int i0 = compareString.IndexOf("system:");
+            bool burnerActive = false;
+            int i0 = report.IndexOf("system:");
             if (i0 < 0)
             {
-                i0 = compareString.IndexOf("system");
+                i0 = report.IndexOf("system");
             }
             if (i0 >= 0)
             {
                 int i1 = i0;
                 // Each search starts at the previous hit, so "device" must follow "system", and
                 // "harddisk" must follow "device".
-                i0 = compareString.IndexOf("device", i0);
+                i0 = report.IndexOf("device", i0);
                 if (i0 >= 0)
                 {
-                    i0 = compareString.IndexOf("harddisk", i0);
+                    i0 = report.IndexOf("harddisk", i0);
                 }
                 if (i0 >= 0)
                 {
-                    flag = true;
+                    burnerActive = true;
                 }
                 else
                 {
                     // The fallback search restarts from the "system" hit, so "hdaudio" needs no
                     // "device" before it.
-                    i0 = compareString.IndexOf("hdaudio", i1);
+                    i0 = report.IndexOf("hdaudio", i1);
                     if (i0 >= 0)
                     {
-                        flag = true;
+                        burnerActive = true;
                     }
                 }
             }
 
-            if (flag)
+            if (burnerActive)
             {
                 Console.WriteLine("burner is active");
             }
@@ -77,7 +76,7 @@ namespace RunPowerCfg
 
             if (debug)
             {
-                Console.WriteLine(ps);
+                Console.WriteLine(report);
             }
         }
     }

@@ -221,24 +221,24 @@ namespace FenraTec
                 }
             }
             string programFiles = GetProgramFilesDir();
-            string launchFunction = Path.Combine(programFiles, "Windows Sidebar\\sidebar.exe");
-            Process.Start(launchFunction);
+            string sidebarPath = Path.Combine(programFiles, "Windows Sidebar\\sidebar.exe");
+            Process.Start(sidebarPath);
         }
 
         public static void RestartSidebar(bool onlyIfRunning)
         {
             try
             {
-                bool allKilled = false;
-                Process[] pName = Process.GetProcessesByName("sidebar");
-                for (int nIndex = 0; nIndex < pName.Length; nIndex++)
+                bool anyKilled = false;
+                Process[] sidebarProcesses = Process.GetProcessesByName("sidebar");
+                for (int nIndex = 0; nIndex < sidebarProcesses.Length; nIndex++)
                 {
                     // A process that refuses to be killed is skipped, so the remaining processes
                     // are still tried.
                     try
                     {
-                        pName[nIndex].Kill();
-                        allKilled = true;
+                        sidebarProcesses[nIndex].Kill();
+                        anyKilled = true;
                     }
                     catch (Exception)
                     {
@@ -246,7 +246,7 @@ namespace FenraTec
                 }
                 // The Sidebar is relaunched only if a kill succeeded, or if the caller wants it
                 // running regardless.
-                if (allKilled || !onlyIfRunning)
+                if (anyKilled || !onlyIfRunning)
                 {
                     StartSideBar(false);
                 }
@@ -256,12 +256,7 @@ namespace FenraTec
 
         public static string GetProgramFilesDir()
         {
-            string result = null;
-            if (result == null || result.Length == 0)
-            {
-                result = Environment.GetEnvironmentVariable("ProgramFiles");
-            }
-            return result;
+            return Environment.GetEnvironmentVariable("ProgramFiles");
         }
 
         public static string GetUserDataPath()

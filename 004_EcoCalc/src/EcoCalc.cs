@@ -4,6 +4,7 @@ using System.Windows.Forms;
 using System.IO;
 using System;
 using svifNS;
+using UPPMX;
 
 namespace EcoCalc
 {
@@ -54,10 +55,10 @@ namespace EcoCalc
 				string stat=string.Format(" {0}\r\n",svif.callTRL("year to date"));
 				string output="";
 				output += "UPPM data\r\n";
-				output += upm.GetEcoElt(4,1)+stod;
-				output += upm.GetEcoElt(4,2)+stat;
-				output += upm.GetEcoElt(5,1)+stod;
-				output += upm.GetEcoElt(5,2)+stat;
+				output += upm.GetEcoElt((int)UPPMControl.DispDataType.sleep,(int)UPPMControl.IntervalType.today)+stod;
+				output += upm.GetEcoElt((int)UPPMControl.DispDataType.sleep,(int)UPPMControl.IntervalType.ytd)+stat;
+				output += upm.GetEcoElt((int)UPPMControl.DispDataType.screenOff,(int)UPPMControl.IntervalType.today)+stod;
+				output += upm.GetEcoElt((int)UPPMControl.DispDataType.screenOff,(int)UPPMControl.IntervalType.ytd)+stat;
 
 				// Path.GetTempPath() ends with a separator, so plain concatenation gives a valid
 				// path; the caller reads this file after the path is printed.

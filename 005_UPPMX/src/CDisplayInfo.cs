@@ -75,9 +75,6 @@ namespace UPPMX
                 // PrimaryDevice, displayDevice keeps its default value.
                 for (uint id = 0; EnumDisplayDevices(null, id, ref d, 0); id++)
                 {
-                    String.Format("{0}, {1}, {2}, {3}, {4}, {5}",
-                        id, d.DeviceName, d.DeviceString, d.StateFlags,
-                        d.DeviceID, d.DeviceKey);
                     if ((d.StateFlags & DisplayDeviceStateFlags.PrimaryDevice) ==
                           DisplayDeviceStateFlags.PrimaryDevice)
                     {

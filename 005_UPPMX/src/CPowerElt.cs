@@ -104,37 +104,37 @@ namespace UPPMX
         private void refresh()
         {
             IntPtr _subhiber = Marshal.AllocHGlobal(Marshal.SizeOf(typeof(Guid)));
-            IntPtr _sub2 = Marshal.AllocHGlobal(Marshal.SizeOf(typeof(Guid)));
-            IntPtr _sub3 = Marshal.AllocHGlobal(Marshal.SizeOf(typeof(Guid)));
-            IntPtr _sub4 = Marshal.AllocHGlobal(Marshal.SizeOf(typeof(Guid)));
-            IntPtr _sub5 = Marshal.AllocHGlobal(Marshal.SizeOf(typeof(Guid)));
-            IntPtr _sub7 = Marshal.AllocHGlobal(Marshal.SizeOf(typeof(Guid)));
-            IntPtr _sub8 = Marshal.AllocHGlobal(Marshal.SizeOf(typeof(Guid)));
+            IntPtr _sleepafter = Marshal.AllocHGlobal(Marshal.SizeOf(typeof(Guid)));
+            IntPtr _hiberafter = Marshal.AllocHGlobal(Marshal.SizeOf(typeof(Guid)));
+            IntPtr _subvideo = Marshal.AllocHGlobal(Marshal.SizeOf(typeof(Guid)));
+            IntPtr _brightness = Marshal.AllocHGlobal(Marshal.SizeOf(typeof(Guid)));
+            IntPtr _subvideo2 = Marshal.AllocHGlobal(Marshal.SizeOf(typeof(Guid)));
+            IntPtr _displayoff = Marshal.AllocHGlobal(Marshal.SizeOf(typeof(Guid)));
 
 
             Guid _subhiberguid =
                 new Guid(0x238C9FA8, 0x0AAD, 0x41ED, 0x83, 0xF4, 0x97, 0xBE, 0x24, 0x2C, 0x8F, 0x20);
-            Guid _subguid2 =
+            Guid _sleepafterguid =
                 new Guid(0x29F6C1DB, 0x86DA, 0x48C5, 0x9F, 0xDB, 0xF2, 0xB6, 0x7B, 0x1F, 0x44, 0xDA);
-            Guid _subguid3 =
+            Guid _hiberafterguid =
                 new Guid(0x9D7815A6, 0x7EE4, 0x497E, 0x88, 0x88, 0x51, 0x5A, 0x05, 0xF0, 0x23, 0x64);
-            Guid _subguid4 =
+            Guid _subvideoguid =
                  new Guid(0x7516b95f, 0xf776, 0x4464, 0x8c, 0x53, 0x06, 0x16, 0x7f, 0x40, 0xcc, 0x99);
-            Guid _subguid5 =
+            Guid _brightnessguid =
                 new Guid(0xADED5E82, 0xB909, 0x4619, 0x99, 0x49, 0xF5, 0xD7, 0x1D, 0xAC, 0x0B, 0xCB);
-            // Same value as _subguid4, marshalled into its own block.
-            Guid _subguid7 = 
+            // Same value as _subvideoguid, marshalled into its own block.
+            Guid _subvideoguid2 = 
                 new Guid(0x7516b95f, 0xf776, 0x4464, 0x8c, 0x53, 0x06, 0x16, 0x7f, 0x40, 0xcc, 0x99);
-            Guid _subguid8 = 
+            Guid _displayoffguid = 
                 new Guid(0x3C0BC021, 0xC8A8, 0x4E07, 0xA9, 0x73, 0x6B, 0x14, 0xCB, 0xCB, 0x2B, 0x7E);
 
             Marshal.StructureToPtr(_subhiberguid, _subhiber, true);
-            Marshal.StructureToPtr(_subguid2, _sub2, true);
-            Marshal.StructureToPtr(_subguid3, _sub3, true);
-            Marshal.StructureToPtr(_subguid4, _sub4, true);
-            Marshal.StructureToPtr(_subguid5, _sub5, true);
-            Marshal.StructureToPtr(_subguid7, _sub7, true);
-            Marshal.StructureToPtr(_subguid8, _sub8, true);
+            Marshal.StructureToPtr(_sleepafterguid, _sleepafter, true);
+            Marshal.StructureToPtr(_hiberafterguid, _hiberafter, true);
+            Marshal.StructureToPtr(_subvideoguid, _subvideo, true);
+            Marshal.StructureToPtr(_brightnessguid, _brightness, true);
+            Marshal.StructureToPtr(_subvideoguid2, _subvideo2, true);
+            Marshal.StructureToPtr(_displayoffguid, _displayoff, true);
 
             uint retVal;
             uint lpBuffSize = 0;
@@ -165,35 +165,35 @@ namespace UPPMX
                 // No retVal from these reads is tested. A read that fails leaves its field at 0,
                 // the default from CLogPowerInfo.
                 retVal = PowerReadACValueIndex(IntPtr.Zero, ptrGuid,
-                    _sub4, _sub5, ref ACInfo.displayBrightness);
+                    _subvideo, _brightness, ref ACInfo.displayBrightness);
                 retVal = PowerReadDCValueIndex(IntPtr.Zero, ptrGuid,
-                    _sub4, _sub5, ref DCInfo.displayBrightness);
+                    _subvideo, _brightness, ref DCInfo.displayBrightness);
 
 
                 // Sleep and hibernate are both read from the _subhiber subgroup. CStatElt later
                 // compares them with elapsed seconds.
                 retVal = PowerReadACValueIndex(IntPtr.Zero, ptrGuid,
-                        _subhiber, _sub2, ref ACInfo.sleep);
+                        _subhiber, _sleepafter, ref ACInfo.sleep);
                 retVal = PowerReadDCValueIndex(IntPtr.Zero, ptrGuid,
-                        _subhiber, _sub2, ref DCInfo.sleep);
+                        _subhiber, _sleepafter, ref DCInfo.sleep);
                 retVal = PowerReadACValueIndex(IntPtr.Zero, ptrGuid,
-                        _subhiber, _sub3, ref ACInfo.hiber);
+                        _subhiber, _hiberafter, ref ACInfo.hiber);
                 retVal = PowerReadDCValueIndex(IntPtr.Zero, ptrGuid,
-                        _subhiber, _sub3, ref DCInfo.hiber);
+                        _subhiber, _hiberafter, ref DCInfo.hiber);
 
                 retVal = PowerReadACValueIndex(IntPtr.Zero, ptrGuid,
-                        _sub7, _sub8, ref ACInfo.displayOff);
+                        _subvideo2, _displayoff, ref ACInfo.displayOff);
                 retVal = PowerReadDCValueIndex(IntPtr.Zero, ptrGuid,
-                        _sub7, _sub8, ref DCInfo.displayOff);
+                        _subvideo2, _displayoff, ref DCInfo.displayOff);
             }
 
             Marshal.FreeHGlobal(_subhiber);
-            Marshal.FreeHGlobal(_sub2);
-            Marshal.FreeHGlobal(_sub3);
-            Marshal.FreeHGlobal(_sub4);
-            Marshal.FreeHGlobal(_sub5);
-            Marshal.FreeHGlobal(_sub7);
-            Marshal.FreeHGlobal(_sub8);
+            Marshal.FreeHGlobal(_sleepafter);
+            Marshal.FreeHGlobal(_hiberafter);
+            Marshal.FreeHGlobal(_subvideo);
+            Marshal.FreeHGlobal(_brightness);
+            Marshal.FreeHGlobal(_subvideo2);
+            Marshal.FreeHGlobal(_displayoff);
         }
 
         /// <summary>

@@ -169,9 +169,8 @@ namespace FARFIDAdmin
 			DataRow[] retRows;
 			//---------------------------------------
 			// this is the  equivelent of LS.Select( @strValue = LS.GetColumnValueAtRow(rowNum) )			
-			object str = GetColumnValueAtRow( source, rowNum);
-			Type objType = str.GetType();
-			if ( objType != typeof ( DBNull ) )
+			object objCellValue = GetColumnValueAtRow( source, rowNum);
+			if ( objCellValue.GetType() != typeof ( DBNull ) )
 			{
 				//
 				// debug support: if the source of the combobox isnt'
@@ -180,10 +179,10 @@ namespace FARFIDAdmin
 				// in nothing).
 				// 
 				// So we'll just default to 0.
-				if (str.ToString()=="")
+				if (objCellValue.ToString()=="")
 					retRows = ((DataTable)_objSource).Select( _strValue + " = " + _defaultValue );
 				else
-					retRows = ((DataTable)_objSource).Select( _strValue + " = " + str.ToString() );
+					retRows = ((DataTable)_objSource).Select( _strValue + " = " + objCellValue.ToString() );
 			}
 			else
 			{

@@ -475,7 +475,7 @@ Public Class frmDetection
                 btnStart.PerformClick()
 
                 UpdateConfig("StartPing", True)
-                UpdateConfig("StartCamera", EncryptString(ModCap.CaptureInformation.Camera.Name))
+                UpdateConfig("StartCamera", base64Encode(ModCap.CaptureInformation.Camera.Name))
             End If
 
         Catch ex As Exception
@@ -790,7 +790,7 @@ Public Class frmDetection
                 tmrCapture.Interval = SkipInterwal
                 tmrPing.Interval = (PingInterwal * 1000)
 
-                UpdateConfig("StartCamera", EncryptString(ModCap.CaptureInformation.Camera.Name))
+                UpdateConfig("StartCamera", base64Encode(ModCap.CaptureInformation.Camera.Name))
 
                 SendingStream = True
 
@@ -908,7 +908,7 @@ Public Class frmDetection
         Dim lookedUp As Boolean
         Do
             Try
-                adrEdit = "http://" & NewHost & "/webcamview/update.do?app_id=" & WebUtility.UrlEncode(AppID) & "&web_cam_id=" & WebUtility.UrlEncode(WebCamID) & "&pwd=" & WebUtility.UrlEncode(EncryptString(Password)) & "&version=" & Version & "&old_web_cam_id=" & WebUtility.UrlEncode(oldWebCamID)
+                adrEdit = "http://" & NewHost & "/webcamview/update.do?app_id=" & WebUtility.UrlEncode(AppID) & "&web_cam_id=" & WebUtility.UrlEncode(WebCamID) & "&pwd=" & WebUtility.UrlEncode(base64Encode(Password)) & "&version=" & Version & "&old_web_cam_id=" & WebUtility.UrlEncode(oldWebCamID)
                 request = DirectCast(WebRequest.Create(adrEdit), HttpWebRequest)
                 response = DirectCast(request.GetResponse(), HttpWebResponse)
                 result = response.Headers.GetValues("Elneto-webcam-response").GetValue(0)
@@ -973,10 +973,10 @@ Public Class frmDetection
                     pboxAssign.Image = New Drawing.Bitmap(GetEmbeddedResourceStream("mobilecamstreamer.selectBox.png"))
                     ISRegister = True
 
-                    AddKeyInConfig("CameraName", EncryptString(ModCap.CaptureInformation.Camera.Name))
-                    AddKeyInConfig("WebCamID", EncryptString(WebCamID))
-                    AddKeyInConfig("Password", EncryptString(Password))
-                    AddKeyInConfig("AppID", EncryptString(AppID))
+                    AddKeyInConfig("CameraName", base64Encode(ModCap.CaptureInformation.Camera.Name))
+                    AddKeyInConfig("WebCamID", base64Encode(WebCamID))
+                    AddKeyInConfig("Password", base64Encode(Password))
+                    AddKeyInConfig("AppID", base64Encode(AppID))
                     MessageBox.Show(GetMessages("MSGRegistered"), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Else
                     MessageBox.Show(result, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -1020,7 +1020,6 @@ Public Class frmDetection
     End Sub
 
     Private Function IsCameraRegistered(ByVal strKey As String) As Boolean
-        Dim xmlNode As XmlNode = xmlDocData.SelectSingleNode("appSettings")
         Dim icount As Integer = 1
         Try
 
@@ -1343,7 +1342,7 @@ Public Class frmDetection
             btnStop.Enabled = False
 
             btnStart.Image = New Drawing.Bitmap(GetEmbeddedResourceStream("mobilecamstreamer.StartService_on.png"))
-            UpdateConfig("StartCamera", EncryptString(ModCap.CaptureInformation.Camera.Name))
+            UpdateConfig("StartCamera", base64Encode(ModCap.CaptureInformation.Camera.Name))
         End If
 
     End Sub
@@ -1415,7 +1414,7 @@ Public Class frmDetection
                 If KeyExists("CameraName" & iCount) = True Then
 
 
-                    UpdateConfig("Password" & iCount, EncryptString(txtPassword.Text))
+                    UpdateConfig("Password" & iCount, base64Encode(txtPassword.Text))
 
                 End If
             Next iCount
@@ -1456,11 +1455,10 @@ Public Class frmDetection
     End Sub
 
     Private Function ISCameraExist(ByVal strKey As String) As Boolean
-        Dim xmlNode As XmlNode = xmlDocData.SelectSingleNode("appSettings")
         Dim icount As Integer = 1
         Try
             If KeyExists(strKey & icount) = True Then
-                If GetKeyValue(strKey & icount) = EncryptString(txtCameraID.Text) Then
+                If GetKeyValue(strKey & icount) = base64Encode(txtCameraID.Text) Then
                     Return True
                 Else
                     Return False
@@ -1477,8 +1475,6 @@ Public Class frmDetection
 
 
     Private Sub mnuExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuExit.Click
-        Dim xmlNode As XmlNode = xmlDocData.SelectSingleNode("appSettings")
-
         Try
             If SendingStream = True Then
                 StopStreming()

@@ -41,8 +41,8 @@ Module modMain
     Public Sub SetAddresses()
         GetConfigValues()
         adrServerIP = "http://" & Host & ":" & Port & "/webcamview/getServerIp.do?app_id=" & Net.WebUtility.UrlEncode(AppID) & "&web_cam_id=" & Net.WebUtility.UrlEncode(WebCamID) & "&version=" & Version
-        adrRegister = "http://" & Host & ":" & Port & "/webcamview/register.do?app_id=" & Net.WebUtility.UrlEncode(AppID) & "&web_cam_id=" & Net.WebUtility.UrlEncode(WebCamID) & "&pwd=" & Net.WebUtility.UrlEncode(EncryptString(Password)) & "&version=" & Version
-        adrEdit = "http://" & NewHost & "/webcamview/update.do?app_id=" & Net.WebUtility.UrlEncode(AppID) & "&web_cam_id=" & Net.WebUtility.UrlEncode(WebCamID) & "&pwd=" & Net.WebUtility.UrlEncode(EncryptString(Password)) & "&version=" & Version & "&old_web_cam_id=" & Net.WebUtility.UrlEncode(oldWebCamID)
+        adrRegister = "http://" & Host & ":" & Port & "/webcamview/register.do?app_id=" & Net.WebUtility.UrlEncode(AppID) & "&web_cam_id=" & Net.WebUtility.UrlEncode(WebCamID) & "&pwd=" & Net.WebUtility.UrlEncode(base64Encode(Password)) & "&version=" & Version
+        adrEdit = "http://" & NewHost & "/webcamview/update.do?app_id=" & Net.WebUtility.UrlEncode(AppID) & "&web_cam_id=" & Net.WebUtility.UrlEncode(WebCamID) & "&pwd=" & Net.WebUtility.UrlEncode(base64Encode(Password)) & "&version=" & Version & "&old_web_cam_id=" & Net.WebUtility.UrlEncode(oldWebCamID)
 
         If ServerToken = String.Empty Then
             adrPing = "http://" & NewHost & "/webcamview/ping.do?app_id=" & Net.WebUtility.UrlEncode(AppID) & "&web_cam_id=" & Net.WebUtility.UrlEncode(WebCamID) & "&version=" & Version
@@ -56,11 +56,9 @@ Module modMain
         adrStop = "http://" & NewHost & "/webcamview/stop.do?app_id=" & Net.WebUtility.UrlEncode(AppID) & "&web_cam_id=" & Net.WebUtility.UrlEncode(WebCamID) & "&version=" & Version
     End Sub
 
-    Function EncryptString(ByVal StringToEncrypt) As String
+    Function base64Encode(ByVal StringToEncode) As String
         Try
-            Dim b As New System.Text.UTF8Encoding()
-
-            Dim Buffer() As Byte = System.Text.Encoding.UTF8.GetBytes(StringToEncrypt)
+            Dim Buffer() As Byte = System.Text.Encoding.UTF8.GetBytes(StringToEncode)
 
             Dim encodedString As String = Convert.ToBase64String(Buffer)
 

@@ -45,10 +45,10 @@ Public Class StreamingTests
             Register(h, "camera1", "secret1")
             Assert.Equal({h.Message("MSGRegistered")}, h.Messages.ToArray())
             Assert.Equal("Ok", Request("ping.do?app_id=&web_cam_id=camera1&version=1.0"))
-            Assert.Equal(EncryptString("Test Camera"), h.DataValue("CameraName1"))
-            Assert.Equal(EncryptString("camera1"), h.DataValue("WebCamID1"))
-            Assert.Equal(EncryptString("secret1"), h.DataValue("Password1"))
-            Assert.Equal(EncryptString(""), h.DataValue("AppID1"))
+            Assert.Equal(base64Encode("Test Camera"), h.DataValue("CameraName1"))
+            Assert.Equal(base64Encode("camera1"), h.DataValue("WebCamID1"))
+            Assert.Equal(base64Encode("secret1"), h.DataValue("Password1"))
+            Assert.Equal(base64Encode(""), h.DataValue("AppID1"))
             Assert.Equal("True", h.DataValue("StartPing"))
             Assert.Equal("camera1", h.Find(Of Label)("lblWebCamIDVal").Text)
             Assert.Equal("Test Camera", h.Find(Of TextBox)("lblWebCamNameVal").Text)
@@ -95,7 +95,7 @@ Public Class StreamingTests
             h.Find(Of TextBox)("txtConfirmPassword").Text = "changed3"
             h.Find(Of Button)("btnSubmit").PerformClick()
             Assert.Equal({h.Message("MSGModifyWebCam")}, h.Messages.ToArray())
-            Assert.Equal(EncryptString("changed3"), h.DataValue("Password1"))
+            Assert.Equal(base64Encode("changed3"), h.DataValue("Password1"))
 
             h.Messages.Clear()
             h.Find(Of Button)("btnUnregistered").PerformClick()
@@ -113,8 +113,8 @@ Public Class StreamingTests
 
     ' Data.xml of a registered camera that streamed before.
     Private Shared Function Registered(ByVal id As String, ByVal playSound As String, ByVal timestamp As String) As String
-        Dim keys = {({"StartPing", "True"}), ({"PushStreamTimestamp", timestamp}), ({"PlaySound", playSound}), ({"StartCamera", EncryptString("Test Camera")}),
-                    ({"CameraName1", EncryptString("Test Camera")}), ({"WebCamID1", EncryptString(id)}), ({"Password1", EncryptString("secret1")}), ({"AppID1", ""})}
+        Dim keys = {({"StartPing", "True"}), ({"PushStreamTimestamp", timestamp}), ({"PlaySound", playSound}), ({"StartCamera", base64Encode("Test Camera")}),
+                    ({"CameraName1", base64Encode("Test Camera")}), ({"WebCamID1", base64Encode(id)}), ({"Password1", base64Encode("secret1")}), ({"AppID1", ""})}
         Return "<appSettings>" & String.Concat(keys.Select(Function(k) "<add key=""" & k(0) & """ value=""" & k(1) & """ />")) & "</appSettings>"
     End Function
 
@@ -176,7 +176,7 @@ Public Class StreamingTests
         SetAddresses()
         Assert.Equal("http://localhost:18089/webcamview/ping.do?app_id=&web_cam_id=camera1&version=1.0&token=t1", adrPing)
         Assert.Equal("http://localhost:18089/webcamview/stop.do?app_id=&web_cam_id=camera1&version=1.0", adrStop)
-        Assert.Equal("pässword", base64Decode(EncryptString("pässword")))
+        Assert.Equal("pässword", base64Decode(base64Encode("pässword")))
         ' Values are URL-encoded, so the server reads back an ID with "&" and a space, and a Base64 "+".
         WebCamID = "cam&1 x"
         Password = "abc~~~"
